@@ -1,0 +1,47 @@
+Option Strict Off
+Option Explicit On
+Imports System.Data.OracleClient
+Imports clsCommDB
+
+Namespace Global.clsIDOT
+
+    ''' <summary>
+    ''' Transfer slips: lines in IDOTM.
+    ''' </summary>
+    Public Class ClsIDOT
+
+        Public mcnnMate As OracleConnection
+        Public mobjcommDB As mclsCommDB
+        Public mtrnOracle As OracleTransaction
+
+        Public mintKaisya As Integer        '会社
+        Public mlngJAN As Long              'JAN
+
+        Private Const C_PGMID As String = "clsIDOT"
+
+        '機能：そのJANの移動明細に新しい仕入単価を載せ、移動原価額を数量から作り直す
+        Public Function Fnc移動_原価変更処理(ByVal intSysDate As Integer, _
+                                             ByVal intSysTime As Integer, _
+                                             ByVal decDKIN As Decimal, _
+                                             ByVal decDKINS As Decimal) As Boolean
+            Dim strSQL As String = ""
+            strSQL = strSQL & " UPDATE IDOTM SET "
+            strSQL = strSQL & "   DKIN    = :DKIN "
+            strSQL = strSQL & "  ,DKINS   = :DKINS "
+            strSQL = strSQL & "  ,DKEI    = KOSU * :DKIN "
+            strSQL = strSQL & "  ,DKEIS   = KOSU * :DKINS "
+            strSQL = strSQL & "  ,HENDATE = :SYSDATE "
+            strSQL = strSQL & "  ,KOSDATE = :SYSDATE "
+            strSQL = strSQL & "  ,KOSTIME = :SYSTIME "
+            strSQL = strSQL & " WHERE KAISYA = :KAISYA "
+            strSQL = strSQL & "   AND JAN    = :JAN "
+
+            Fnc移動_原価変更処理 = mobjcommDB.FncParam_Write_Exec(mcnnMate, mtrnOracle, C_PGMID, strSQL, _
+                                        "DKIN", decDKIN, "DKINS", decDKINS, _
+                                        "SYSDATE", intSysDate, "SYSTIME", intSysTime, _
+                                        "KAISYA", mintKaisya, "JAN", mlngJAN)
+        End Function
+
+    End Class
+
+End Namespace
