@@ -1253,6 +1253,11 @@ Chk_skip:
             Exit Function
         End If
 
+        ' intALL_DKIN_Chg 1 spreads the new purchase price of the JAN over every record.
+        If mudtM(intLine).intALL_DKIN_Chg = 1 Then
+            FncSITZM_Update_Sub = FncAll_原価変更処理(mudtM(intLine))
+        End If
+
         Dim intOLD_S_DATE As Integer = mudtM(intLine).intS_DATE
         '店頭投入日の処理
         If FncSITZM_Update_Sub AndAlso

@@ -1,6 +1,9 @@
 Imports System.Data.OracleClient
 Imports SITZ = clsSITZ_DI.ClsSITZ_DI
 
+' Every ClsSITZ_DI appends to the same clsCommDB.log.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ' A fresh stand-in database made from the shipped schema, joined to ClsSITZ_DI as a caller does.
 Module TestDB
 
