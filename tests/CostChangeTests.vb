@@ -5,14 +5,7 @@ Public Class CostChangeTests
 
     Private Const JAN As Long = 4900000000001
 
-    Private Function FncInsert(ByVal cnnMate As Object, ByVal ParamArray udtLines() As SITZ.Data_M) As Integer
-        Dim objSITZ = FncNew_SITZ(cnnMate, 1)
-        SubSet_Slip(objSITZ, udtLines)
-        Assert.True(objSITZ.FncSITZ_Insert_Syori())
-        Return objSITZ.mudtKey.intSEQ
-    End Function
-
-    Private Sub SubUpdate(ByVal cnnMate As Object, ByVal intSEQ As Integer, ByVal decDKIN As Decimal, ByVal intChg As Integer)
+    Private Sub SubUpdate(ByVal cnnMate As System.Data.OracleClient.OracleConnection, ByVal intSEQ As Integer, ByVal decDKIN As Decimal, ByVal intChg As Integer)
         Dim objSITZ = FncNew_SITZ(cnnMate, 1)
         Dim udtM = FncLine(1, JAN, 3, decDKIN, 200)
         udtM.intALL_DKIN_Chg = intChg
@@ -24,8 +17,8 @@ Public Class CostChangeTests
     <Fact>
     Public Sub Update_with_ALL_DKIN_Chg_spreads_the_new_price_over_every_record_of_the_JAN()
         Dim cnnMate = FncNew_DB()
-        Dim intSEQ_A = FncInsert(cnnMate, FncLine(1, JAN, 3, 100, 200))
-        Dim intSEQ_B = FncInsert(cnnMate, FncLine(1, JAN, 2, 100, 200), FncLine(2, 4900000000002, 1, 50, 80))
+        Dim intSEQ_A = FncInsert_Slip(cnnMate, 1, FncLine(1, JAN, 3, 100, 200)).mudtKey.intSEQ
+        Dim intSEQ_B = FncInsert_Slip(cnnMate, 1, FncLine(1, JAN, 2, 100, 200), FncLine(2, 4900000000002, 1, 50, 80)).mudtKey.intSEQ
         FncExec(cnnMate, "INSERT INTO ZAITZ (KAISYA, TENPO, JAN, ZKOSU, DKIN, DKINS, ZDKEI, ZDKEIS) VALUES (1, 6, " & JAN & ", 10, 100, 100, 1000, 1000)")
         FncExec(cnnMate, "INSERT INTO IDOTM (KAISYA, TENPO, SEQ, GYO, JAN, KOSU, DKIN, DKINS, DKEI, DKEIS) VALUES (1, 6, 1, 1, " & JAN & ", 4, 100, 100, 400, 400)")
         FncExec(cnnMate, "INSERT INTO URTZM (KAISYA, TENPO, SEQ, GYO, JAN, KOSU, GENKIN, GENKINS, GENKEI, GENKEIS) VALUES (1, 6, 1, 1, " & JAN & ", 5, 100, 100, 500, 500)")

@@ -1,4 +1,5 @@
 Imports System.Data.OracleClient
+Imports Xunit
 Imports SITZ = clsSITZ_DI.ClsSITZ_DI
 
 ' Every ClsSITZ_DI appends to the same clsCommDB.log.
@@ -70,6 +71,36 @@ Module TestDB
         objSITZ.mintT_udt_Max = 1
         objSITZ.mudtT = New SITZ.Data_T() {Nothing, udtT}
     End Sub
+
+    Public Function FncInsert_Slip(ByVal cnnMate As OracleConnection, ByVal intKUBN As Integer, _
+                                   ByVal ParamArray udtLines() As SITZ.Data_M) As SITZ
+        Dim objSITZ As SITZ = FncNew_SITZ(cnnMate, intKUBN)
+        SubSet_Slip(objSITZ, udtLines)
+        Assert.True(objSITZ.FncSITZ_Insert_Syori())
+        Return objSITZ
+    End Function
+
+    ' A sub row of the line at mudtM index intParent.
+    Public Sub SubAdd_Bara(ByVal objSITZ As SITZ, ByVal intParent As Integer, ByVal udtMB As SITZ.Data_M)
+        objSITZ.mintMB_udt_Max += 1
+        ReDim Preserve objSITZ.mudtMB(objSITZ.mintMB_udt_Max)
+        udtMB.intLine = intParent
+        udtMB.intBGYO = objSITZ.mintMB_udt_Max
+        objSITZ.mudtMB(objSITZ.mintMB_udt_Max) = udtMB
+    End Sub
+
+    Public Sub SubSNAME(ByVal cnnMate As OracleConnection, ByVal intSUB As Integer, ByVal decVALUE1 As Decimal)
+        FncExec(cnnMate, "DELETE FROM SNAME WHERE SUB = " & intSUB)
+        FncExec(cnnMate, "INSERT INTO SNAME (KAISYA, MAIN, SUB, VALUE1) VALUES (1, 999, " & intSUB & ", " & decVALUE1 & ")")
+    End Sub
+
+    Public Sub SubSYOHN(ByVal cnnMate As OracleConnection, ByVal intTenpo As Integer, ByVal lngJAN As Long)
+        FncExec(cnnMate, "INSERT INTO SYOHN (KAISYA, TENPO, CD, NM, DKIN, ZKOSU, SSDATE) VALUES (1, " & intTenpo & ", " & lngJAN & ", 'X', 100, 0, 0)")
+    End Sub
+
+    Public Function FncDec(ByVal cnnMate As OracleConnection, ByVal strSQL As String) As Decimal
+        Return CDec(FncValue(cnnMate, strSQL))
+    End Function
 
     Public Sub FncExec(ByVal cnnMate As OracleConnection, ByVal strSQL As String)
         Dim cmdMate As New OracleCommand
