@@ -205,24 +205,10 @@ Namespace Global.clsSYOHN
                                           ByVal intSysDate As Integer, _
                                           ByVal intSysTime As Integer) As Boolean
             Fnc取引日付_Syori = True
-            If intSyubetu <> 36 Then
-                Exit Function
+            If intSyubetu = 36 Then
+                Fnc取引日付_Syori = Fnc新売日_Update(intDate, intKaisya, intTenpo, lngJAN, intSysDate, intSysTime, _
+                                        "   AND ( NVL(SSDATE, 0) = 0 OR SSDATE > :SSDATE ) ")
             End If
-
-            Dim strSQL As String = ""
-            strSQL = strSQL & " UPDATE SYOHN SET "
-            strSQL = strSQL & "   SSDATE  = :SSDATE "
-            strSQL = strSQL & "  ,HENDATE = :SYSDATE "
-            strSQL = strSQL & "  ,KOSDATE = :SYSDATE "
-            strSQL = strSQL & "  ,KOSTIME = :SYSTIME "
-            strSQL = strSQL & " WHERE KAISYA = :KAISYA "
-            strSQL = strSQL & "   AND TENPO  = :TENPO "
-            strSQL = strSQL & "   AND CD     = :CD "
-            strSQL = strSQL & "   AND ( NVL(SSDATE, 0) = 0 OR SSDATE > :SSDATE ) "
-
-            Fnc取引日付_Syori = mobjcommDB.FncParam_Write_Exec(mcnnMate, mtrnOracle, C_PGMID, strSQL, _
-                                    "SSDATE", intDate, "SYSDATE", intSysDate, "SYSTIME", intSysTime, _
-                                    "KAISYA", intKaisya, "TENPO", intTenpo, "CD", lngJAN)
         End Function
 
         '機能：店頭投入日の処理（納品日、空(0,99999999)なら取引日付を新売日 SSDATE へ）
@@ -233,6 +219,7 @@ Namespace Global.clsSYOHN
                                             ByVal intKaisya As Integer, _
                                             ByVal lngJAN As Long) As Boolean
             Dim objSname As New mclsSNAME
+            Dim strJoken As String = ""
             objSname.mcnnMate = mcnnMate
             objSname.mobjcommDB = mobjcommDB
             With objSname.mudtSNAME(0)
@@ -241,11 +228,26 @@ Namespace Global.clsSYOHN
                 .mlngSUB = 66
             End With
             objSname.fncその他名_get()
+            If objSname.mudtSNAME(0).mdecVALUE1 = 1 Then
+                strJoken = "   AND NVL(SSDATE, 0) = 0 "
+            End If
 
             If intNDATE = 0 Or intNDATE = 99999999 Then
                 intNDATE = intS_DATE
             End If
 
+            Fnc店頭投入日_Syori = Fnc新売日_Update(intNDATE, intKaisya, intTenpo, lngJAN, _
+                                    mobjcommDB.mintSYSDATE, mobjcommDB.mintSYSDATE_Time, strJoken)
+        End Function
+
+        '機能：新売日 SSDATE の更新（strJoken は追加の条件）
+        Private Function Fnc新売日_Update(ByVal intDate As Integer, _
+                                          ByVal intKaisya As Integer, _
+                                          ByVal intTenpo As Integer, _
+                                          ByVal lngJAN As Long, _
+                                          ByVal intSysDate As Integer, _
+                                          ByVal intSysTime As Integer, _
+                                          ByVal strJoken As String) As Boolean
             Dim strSQL As String = ""
             strSQL = strSQL & " UPDATE SYOHN SET "
             strSQL = strSQL & "   SSDATE  = :SSDATE "
@@ -255,13 +257,10 @@ Namespace Global.clsSYOHN
             strSQL = strSQL & " WHERE KAISYA = :KAISYA "
             strSQL = strSQL & "   AND TENPO  = :TENPO "
             strSQL = strSQL & "   AND CD     = :CD "
-            If objSname.mudtSNAME(0).mdecVALUE1 = 1 Then
-                strSQL = strSQL & "   AND NVL(SSDATE, 0) = 0 "
-            End If
+            strSQL = strSQL & strJoken
 
-            Fnc店頭投入日_Syori = mobjcommDB.FncParam_Write_Exec(mcnnMate, mtrnOracle, C_PGMID, strSQL, _
-                                    "SSDATE", intNDATE, _
-                                    "SYSDATE", mobjcommDB.mintSYSDATE, "SYSTIME", mobjcommDB.mintSYSDATE_Time, _
+            Fnc新売日_Update = mobjcommDB.FncParam_Write_Exec(mcnnMate, mtrnOracle, C_PGMID, strSQL, _
+                                    "SSDATE", intDate, "SYSDATE", intSysDate, "SYSTIME", intSysTime, _
                                     "KAISYA", intKaisya, "TENPO", intTenpo, "CD", lngJAN)
         End Function
 
