@@ -981,6 +981,9 @@ Public Class ClsSITZ_DI
                         Exit Function
                     End If
                 End If
+            Else
+                FncSITZM_Insert_Sub = False
+                Exit Function
             End If
         Else
             FncSITZM_Insert_Sub = False
@@ -1338,10 +1341,14 @@ Chk_skip:
             Case 1 '商品マスター更新
                 If Fnc商品マスター_変更(Item) Then
                     Fnc商品マスター処理 = mobjSyohn.Fnc送信商品ファイル処理(1)
+                Else
+                    Fnc商品マスター処理 = False
                 End If
             Case 2 '商品マスター新規
                 If Fnc商品マスター_新規(Item) Then
                     Fnc商品マスター処理 = mobjSyohn.Fnc送信商品ファイル処理(1)
+                Else
+                    Fnc商品マスター処理 = False
                 End If
         End Select
 

@@ -37,6 +37,27 @@ Public Class ProductTests
     End Sub
 
     <Fact>
+    Public Sub A_failed_product_master_write_fails_the_line_and_leaves_no_slip()
+        Dim cnnMate = FncNew_DB()
+        SubSYOHN(cnnMate, TENPO, JAN1)
+        FncExec(cnnMate, "CREATE TRIGGER SYOHN_NG BEFORE INSERT ON SYOHN BEGIN SELECT RAISE(ABORT, 'NG'); END")
+        Dim objSITZ = FncNew_SITZ(cnnMate, 1)
+        SubSet_Slip(objSITZ, FncFlag(FncLine(1, JAN1, 3, 100, 200), 2, "商品A"))
+        Assert.False(objSITZ.FncSITZ_Insert_Syori())
+        Assert.Equal(0L, FncValue(cnnMate, "SELECT COUNT(*) FROM SITZM"))
+
+        FncExec(cnnMate, "DROP TRIGGER SYOHN_NG")
+        Dim intSEQ = FncInsert_Slip(cnnMate, 1, FncLine(1, JAN1, 3, 100, 200)).mudtKey.intSEQ
+        FncExec(cnnMate, "CREATE TRIGGER SYOHN_NG BEFORE UPDATE OF NM ON SYOHN BEGIN SELECT RAISE(ABORT, 'NG'); END")
+        objSITZ = FncNew_SITZ(cnnMate, 1)
+        SubSet_Slip(objSITZ, FncFlag(FncLine(1, JAN1, 5, 100, 200), 1, "商品B"))
+        objSITZ.mudtKey.intSEQ = intSEQ
+        Assert.False(objSITZ.FncSITZ_Update_Syori())
+        Assert.Equal(3D, FncDec(cnnMate, "SELECT KOSU FROM SITZM"))
+        cnnMate.Close()
+    End Sub
+
+    <Fact>
     Public Sub Sub_rows_of_new_products_get_a_store_copy_unless_SUB_40_keeps_products_at_store_0()
         Dim cnnMate = FncNew_DB()
         SubSYOHN(cnnMate, 0, JAN2)
