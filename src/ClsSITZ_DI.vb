@@ -1817,15 +1817,17 @@ Chk_skip:
         '
 
 
+        ' Stored values carry the sign of the kind. They are held positive, as in mudtM.
+        subSign_Check()
         If fncSQL_Read_Exec() Then
             Do Until mdrdMate.Read = False
                 mintMBD_udt_Max = mintMBD_udt_Max + 1
                 ReDim Preserve mudtMBD(mintMBD_udt_Max)
                 With mudtMBD(mintMBD_udt_Max)
                     .lngJan_Old = mdrdMate("JAN")
-                    .decZKOSU_Old = mdrdMate("KOSU")                  '明細数量
-                    .decZDKEI_Old = mdrdMate("DKEI")                  '仕入金額
-                    .decZUKEI_Old = mdrdMate("UKEI")
+                    .decZKOSU_Old = CDec(mdrdMate("KOSU")) * mintSign '明細数量
+                    .decZDKEI_Old = CDec(mdrdMate("DKEI")) * mintSign '仕入金額
+                    .decZUKEI_Old = CDec(mdrdMate("UKEI")) * mintSign
                 End With
             Loop
         End If

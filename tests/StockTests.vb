@@ -57,20 +57,22 @@ Public Class StockTests
         cnnMate.Close()
     End Sub
 
-    <Fact>
-    Public Sub Update_takes_off_the_old_values_and_delete_and_sub_rows_reverse_theirs()
+    <Theory>
+    <InlineData(1, 1)>
+    <InlineData(2, -1)>
+    Public Sub Update_takes_off_the_old_values_and_delete_and_sub_rows_reverse_theirs(ByVal intKUBN As Integer, ByVal intSign As Integer)
         Dim cnnMate = FncNew_DB()
         SubSNAME(cnnMate, 25, 1)
         SubSYOHN(cnnMate, TENPO, JAN1)
         SubSYOHN(cnnMate, TENPO, JAN2)
-        Dim objIns = FncNew_SITZ(cnnMate, 1)
+        Dim objIns = FncNew_SITZ(cnnMate, intKUBN)
         SubSet_Slip(objIns, FncLine(1, JAN1, 3, 100, 200))
         SubAdd_Bara(objIns, 1, FncLine(0, JAN2, 2, 10, 20))
         Assert.True(objIns.FncSITZ_Insert_Syori())
-        Assert.Equal(3D, FncZKOSU(cnnMate, JAN1))
-        Assert.Equal(2D, FncZKOSU(cnnMate, JAN2))
+        Assert.Equal(3D * intSign, FncZKOSU(cnnMate, JAN1))
+        Assert.Equal(2D * intSign, FncZKOSU(cnnMate, JAN2))
 
-        Dim objUpd = FncNew_SITZ(cnnMate, 1)
+        Dim objUpd = FncNew_SITZ(cnnMate, intKUBN)
         Dim udtM = FncLine(1, JAN1, 5, 100, 200)
         udtM.lngJan_Old = JAN1
         udtM.decZKOSU_Old = 3
@@ -78,10 +80,10 @@ Public Class StockTests
         SubAdd_Bara(objUpd, 1, FncLine(0, JAN2, 1, 10, 20))
         objUpd.mudtKey.intSEQ = objIns.mudtKey.intSEQ
         Assert.True(objUpd.FncSITZ_Update_Syori())
-        Assert.Equal(5D, FncZKOSU(cnnMate, JAN1))
-        Assert.Equal(1D, FncZKOSU(cnnMate, JAN2))
+        Assert.Equal(5D * intSign, FncZKOSU(cnnMate, JAN1))
+        Assert.Equal(1D * intSign, FncZKOSU(cnnMate, JAN2))
 
-        Dim objDel = FncNew_SITZ(cnnMate, 1)
+        Dim objDel = FncNew_SITZ(cnnMate, intKUBN)
         udtM.decZKOSU_Old = 5
         SubSet_Slip(objDel, udtM)
         objDel.mudtKey.intSEQ = objIns.mudtKey.intSEQ
