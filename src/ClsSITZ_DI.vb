@@ -488,6 +488,7 @@ Public Class ClsSITZ_DI
             End With
 
             mdrdMate = mcmdMate.ExecuteReader()
+            mdrdMate.Close()
 
             blnRtn = True
 
@@ -925,12 +926,13 @@ Public Class ClsSITZ_DI
 
                             '合計レコード作成
                             For intLine As Integer = 1 To mintT_udt_Max
-                                ' A failed total insert does not stop the loop, but the result
-                                ' stays False, so no commit follows.
+                                ' A failed total insert has rolled back, so the loop stops and
+                                ' no commit follows.
                                 subMakeSQL_Insert_T(intLine)
                                 If FncSQL_Write_Exec() Then
                                 Else
                                     FncSITZ_Insert_Syori = False
+                                    Exit For
                                 End If
                             Next intLine
                         Else
@@ -1192,6 +1194,7 @@ Chk_skip:
                             If FncSQL_Write_Exec() Then
                             Else
                                 FncSITZ_Update_Syori = False
+                                Exit For
                             End If
                         Next intLine
                     Else
