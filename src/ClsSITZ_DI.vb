@@ -1020,7 +1020,7 @@ Public Class ClsSITZ_DI
         If FncSITZM_Insert_Sub Then
             ' The last purchase price is written only when the setting is 1, the line has a JAN,
             ' it is not a special sale (TOKUBAI 0) and it has no error flag.
-            If CInt(mobjcommDB.Xml初期設定.Xml最終仕入Set) = 1 Then
+            If mobjcommDB.Xml初期設定.Xml最終仕入Set = 1 Then
                 If mudtM(intLine).lngJAN > 0 And _
                     mudtM(intLine).intTOKUBAI = 0 Then
                     If mudtKey.intKUBN = 1 Or mudtKey.intKUBN = 11 Then
@@ -1164,16 +1164,13 @@ Public Class ClsSITZ_DI
                 Next intChk
 
                 If FncSITZ_Update_Syori Then
-                    Dim objTenpoCntrl As Boolean = False
                     ' New sub rows are written and their stock added before the old sub rows read
                     ' by SubBara_Data_Get are reversed. Both steps must succeed.
-                    objTenpoCntrl = FncMakeSQL_Insert_Bara()
-                    If objTenpoCntrl = False Then
+                    If FncMakeSQL_Insert_Bara() = False Then
                         FncSITZ_Update_Syori = False
                         GoTo Chk_skip
                     Else
-                        objTenpoCntrl = FncMakeSQL_Delete_Bara()
-                        If objTenpoCntrl = False Then
+                        If FncMakeSQL_Delete_Bara() = False Then
                             FncSITZ_Update_Syori = False
                             GoTo Chk_skip
                         End If
@@ -1288,7 +1285,7 @@ Chk_skip:
 
         '最終仕入情報の保持
         If FncSITZM_Update_Sub Then
-            If CInt(mobjcommDB.Xml初期設定.Xml最終仕入Set) = 1 Then
+            If mobjcommDB.Xml初期設定.Xml最終仕入Set = 1 Then
                 If mudtM(intLine).lngJAN > 0 And _
                     mudtM(intLine).intTOKUBAI = 0 Then
                     If mudtKey.intKUBN = 1 Or mudtKey.intKUBN = 11 Then
@@ -2172,7 +2169,6 @@ Chk_skip:
 
     '機能：SQL文実行（Insert,Update,Delete)
     Public Function FncSQL_Write_Exec() As Boolean
-        Dim intCount As Integer
         Try
             '順番
             'TRANSACTION-SET
@@ -2184,7 +2180,7 @@ Chk_skip:
                 .CommandText = mstrSQL
             End With
 
-            intCount = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
             FncSQL_Write_Exec = True
         Catch objException As Exception
             ' Any failed statement rolls back the whole transaction here. Callers only stop and
@@ -2472,8 +2468,8 @@ Chk_skip:
         Dim strSSIZE As String = ""
         Dim strCOLOR As String = ""
 
-        strSSIZE = Fncバイトカット(Item.strCOLONAME, 10)
-        strCOLOR = Fncバイトカット(Item.strSIZENAME, 10)
+        strCOLOR = Fncバイトカット(Item.strCOLONAME, 10)
+        strSSIZE = Fncバイトカット(Item.strSIZENAME, 10)
         ' For mintMate below 2, cost amounts are copied from purchase amounts. Item is a ByVal
         ' structure copy, so mudtM is not changed.
         If mintMate < 2 Then
@@ -2604,9 +2600,9 @@ Chk_skip:
         mstrSQL = mstrSQL & " ,  " & Item.intHGyo
         mstrSQL = mstrSQL & " ,  " & Item.intMGyo
         mstrSQL = mstrSQL & " ,  " & mudtKey.intCYOUAI
-        mstrSQL = mstrSQL & " ,'" & Replace(strCOLOR, "'", "''") & "'"
-
         mstrSQL = mstrSQL & " ,'" & Replace(strSSIZE, "'", "''") & "'"
+
+        mstrSQL = mstrSQL & " ,'" & Replace(strCOLOR, "'", "''") & "'"
 
         mstrSQL = mstrSQL & " ,  " & Item.intMPOS
         mstrSQL = mstrSQL & " ,  " & Item.intSIZEPAT
